@@ -149,3 +149,37 @@ Public Class UpdateArgsClass
     Public _UpdateRequired As String
     Public _VersionNotes As String
 End Class
+Public Class ErrorLogClass
+    Public _FileName As String
+    Public _FileDate As String
+    Public _FileVersion As String
+    Public _FileDesciption As String
+    Public _UserDescription As String
+    Public _UserHash As String
+End Class
+Public Class FileListDataClass
+    Public Id As Integer
+    Public DownloadPath As String
+    Public InstallPath As String
+End Class
+Public Class FileListData
+    Public Id As Integer
+    Public TIMESTAMP As String
+    Public InRingFileName As String
+    Public EntranceFileName As String
+    Public Alpha As Boolean
+    Public Beta As Boolean
+    Public PublicRelease As Boolean
+    Public PreviewImage As String
+    Public PofoMoveset As Boolean
+    Public PofoFileName As String
+    Public MoveFileName As String
+    Public HashTag1 As String
+    Public HashTag2 As String
+    Public HashTag3 As String
+    Public HashTag4 As String
+    Public HashTag5 As String
+    Public WrestlerName As String
+    Public Source As String
+    Public Attire As String
+End Class

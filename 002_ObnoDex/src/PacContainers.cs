@@ -158,7 +158,7 @@ namespace ObnoDex
                 {
                     if (Operators.CompareString(Part.Name, DataName, false) == 0)
                     {
-                        FileReader.BaseStream.Seek(Part.Offset, SeekOrigin.Begin);
+                        FileReader.BaseStream.Seek(PachFileList[0].Offset + Part.Offset, SeekOrigin.Begin);
                         byte[] temp_data = FileReader.ReadBytes(ReadableLength(Part.Length));
                         FileReader.Close();
                         return temp_data;
@@ -176,10 +176,7 @@ namespace ObnoDex
             {
                 return null;
             }
-            FileReader.BaseStream.Seek(PachFileList[PachCount].Offset, SeekOrigin.Begin);
-            byte[] TempData = FileReader.ReadBytes(ReadableLength(PachFileList[PachCount].Length));
-            FileReader.Close();
-            return TempData;
+            return ReadPart(PachFileList[PachCount], DataCount);
 
         }
 
@@ -189,20 +186,66 @@ namespace ObnoDex
             {
                 return null;
             }
-            FileReader.BaseStream.Seek(PachFileList[PachCount].Offset, SeekOrigin.Begin);
-            byte[] TempData = FileReader.ReadBytes(ReadableLength(PachFileList[PachCount].Length));
-            FileReader.Close();
-            return TempData;
+            return ReadPart(PachFileList[PachCount], DataName);
 
         }
 
         public static object ReturnDataPart(string FilePath, int DataCount, string PachName)
         {
-            return null;
+            if (OpenPacFile(FilePath) == null) // Make sure the file could be opened
+            {
+                return null;
+            }
+            return ReadPart(FindPach(PachName), DataCount);
         }
 
         public static object ReturnDataPart(string FilePath, string DataName, string PachName)
         {
+            if (OpenPacFile(FilePath) == null) // Make sure the file could be opened
+            {
+                return null;
+            }
+            return ReadPart(FindPach(PachName), DataName);
+        }
+
+        // The container of the open file with the given name, or null
+        private static PachInformation FindPach(string PachName)
+        {
+            foreach (PachInformation SentPach in PachFileList)
+            {
+                if (Operators.CompareString(SentPach.Name, PachName, false) == 0)
+                {
+                    return SentPach;
+                }
+            }
+            return null;
+        }
+
+        // Read a part of the given container; null when the container or the part isn't there
+        private static object ReadPart(PachInformation Pach, int DataCount)
+        {
+            if (Pach == null || Pach.PachParts == null || Pach.PachParts.Length <= DataCount || Pach.PachParts[DataCount] == null)
+            {
+                return null;
+            }
+            FileReader.BaseStream.Seek(Pach.Offset + Pach.PachParts[DataCount].Offset, SeekOrigin.Begin);
+            byte[] TempData = FileReader.ReadBytes(ReadableLength(Pach.PachParts[DataCount].Length));
+            FileReader.Close();
+            return TempData;
+        }
+
+        private static object ReadPart(PachInformation Pach, string DataName)
+        {
+            if (Pach != null && Pach.PachParts != null)
+            {
+                for (int i = 0; i < Pach.PachParts.Length; i++)
+                {
+                    if (Operators.CompareString(Pach.PachParts[i].Name, DataName, false) == 0)
+                    {
+                        return ReadPart(Pach, i);
+                    }
+                }
+            }
             return null;
         }
 
@@ -211,6 +254,7 @@ namespace ObnoDex
         // OpenPacFile: Open a .pac file and get a list of where the files are
         public static object OpenPacFile(string FilePath)
         {
+            FileReader?.Close(); // A listing or a request that found nothing leaves the last file open
             FileReader = new BinaryReader(File.Open(FilePath, FileMode.Open, FileAccess.Read)); // Open the .pac file
             FileLength = FileReader.BaseStream.Length; // Get the file's total length
 

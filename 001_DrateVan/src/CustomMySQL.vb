@@ -1,10 +1,12 @@
 Imports System.Management
 Public Class CustomMysql
+    ' The database server every connection uses.
+    Public Shared DatabaseServer As String = "db-host.example"
 
     Public Shared Sub SubmitLogMySQL(SubmittedLog As ErrorLogClass)
         Dim SubmitConnect As New MySql.Data.MySqlClient.MySqlConnection
         Dim Insertquery As String = "INSERT INTO HashTable (FileName,FileDate,FileVersion,FileDescription,UserDescription,SubmittedHash,UHashID) values (@FName,@FDate,@FVer,@FDesc,@UDesc,@Hash,@UHID)"
-        Dim ConnectionString As String = "server=db-host.example;uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
+        Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using SubmitCommand As New MySql.Data.MySqlClient.MySqlCommand
                 With SubmitCommand
@@ -34,7 +36,7 @@ Public Class CustomMysql
     Public Shared Sub EnterCodeMySQL(EnteredCode As String, HardWareIDNum As String)
         Dim SubmitConnect As New MySql.Data.MySqlClient.MySqlConnection
         Dim Insertquery As String = "INSERT INTO UserCodes (HardwareID,SubmittedCode) values (@Hard,@Code) ON DUPLICATE KEY UPDATE TIMESTAMP=default;"
-        Dim ConnectionString As String = "server=db-host.example;uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
+        Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using SubmitCommand As New MySql.Data.MySqlClient.MySqlCommand
                 With SubmitCommand
@@ -63,7 +65,7 @@ Public Class CustomMysql
         Dim RefreshOut(1000) As RefreshClass
         Dim RefQuery As String = "SELECT Code,AlreadyUsed FROM RefreshCodes"
         Dim ViewConnect As New MySql.Data.MySqlClient.MySqlConnection
-        Dim ConnectionString As String = "server=db-host.example;uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
+        Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using RefCommand As New MySql.Data.MySqlClient.MySqlCommand
                 With RefCommand
@@ -106,7 +108,7 @@ Public Class CustomMysql
     Public Shared Sub RefreshTakeMySQL(EnteredCode As String)
         Dim SubmitConnect As New MySql.Data.MySqlClient.MySqlConnection
         Dim Insertquery As String = "UPDATE RefreshCodes SET AlreadyUsed=1, TIMESTAMP= DEFAULT  WHERE Code= @Code"
-        Dim ConnectionString As String = "server=db-host.example;uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
+        Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using SubmitCommand As New MySql.Data.MySqlClient.MySqlCommand
                 With SubmitCommand
@@ -155,7 +157,7 @@ Public Class CustomMysql
         End If
         SQLQuery = SQLQuery & " and " & GameNameFull.ToString & " = 1"
         Dim ViewConnect As New MySql.Data.MySqlClient.MySqlConnection
-        Dim ConnectionString As String = "server=db-host.example;uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolFileDatabase;port=3211;"
+        Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolFileDatabase;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using ViewCommand As New MySql.Data.MySqlClient.MySqlCommand
                 With ViewCommand
@@ -196,7 +198,7 @@ Public Class CustomMysql
             UpdateQuery = "SELECT VersionNumber,Required,Alpha,Beta,Notes FROM AppVersion where Alpha = 0 and Beta = 0  ORDER BY id DESC LIMIT 1 "
         End If
         Dim UpdateConnect As New MySql.Data.MySqlClient.MySqlConnection
-        Dim ConnectionString As String = "server=db-host.example;uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolFileDatabase;port=3211;"
+        Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolFileDatabase;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using UpdateCommand As New MySql.Data.MySqlClient.MySqlCommand
                 With UpdateCommand
@@ -252,7 +254,7 @@ Public Class CustomMysql
         Next
         PullQuery = PullQuery & " LIMIT 10000"
         Dim ListConnect As New MySql.Data.MySqlClient.MySqlConnection
-        Dim ConnectionString As String = "server=db-host.example;uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolFileDatabase;port=3211;"
+        Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolFileDatabase;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using ListCommand As New MySql.Data.MySqlClient.MySqlCommand
                 With ListCommand
@@ -347,7 +349,7 @@ Public Class CustomMysql
     Friend Shared Sub ReportDownloadSQL(FileID As Integer, UniqueID As String)
         Dim SubmitConnect As New MySql.Data.MySqlClient.MySqlConnection
         Dim Insertquery As String = "INSERT INTO Downloads (Fileid,UniqueID) values (@File,@Unique)"
-        Dim ConnectionString As String = "server=db-host.example;uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
+        Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using SubmitCommand As New MySql.Data.MySqlClient.MySqlCommand
                 With SubmitCommand
@@ -452,7 +454,7 @@ Public Class CustomMysql
         Dim ModderOut As ModUploaderClass = Nothing
         Dim ModdingQuery = "SELECT Code,ModderName,HardwareID FROM ModMakerCodes where Code = @Code"
         Dim ModdingConnect As New MySql.Data.MySqlClient.MySqlConnection
-        Dim ConnectionString As String = "server=db-host.example;uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
+        Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using ModCommand As New MySql.Data.MySqlClient.MySqlCommand
                 With ModCommand
@@ -493,7 +495,7 @@ Public Class CustomMysql
     Public Shared Sub ModUploadUpdateMySQL(EnteredCode As String, HardwareIDCode As String)
         Dim ModdingConnect As New MySql.Data.MySqlClient.MySqlConnection
         Dim Insertquery As String = "UPDATE ModMakerCodes SET HardwareID= @Hardware, TIMESTAMP= DEFAULT  WHERE Code= @Code"
-        Dim ConnectionString As String = "server=db-host.example;uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
+        Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using ModCommand As New MySql.Data.MySqlClient.MySqlCommand
                 With ModCommand
@@ -524,7 +526,7 @@ Public Class CustomMysql
         Dim DownLogOut(1000) As ModDownloadsLogs
         Dim PullQuery As String = "SELECT TIMESTAMP,Fileid FROM Downloads where UniqueID = @UnID"
         Dim DownloadConnect As New MySql.Data.MySqlClient.MySqlConnection
-        Dim ConnectionString As String = "server=db-host.example;uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
+        Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using ModCommand As New MySql.Data.MySqlClient.MySqlCommand
                 With ModCommand
@@ -567,7 +569,7 @@ Public Class CustomMysql
         Dim ErrorOut(1000) As UserErrorLogs
         Dim PullQuery As String = "SELECT TIMESTAMP,FileName,FileDate,FileVersion,FileDescription,UserDescription FROM HashTable where UHashID = @UnID"
         Dim DownloadConnect As New MySql.Data.MySqlClient.MySqlConnection
-        Dim ConnectionString As String = "server=db-host.example;uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
+        Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using ModCommand As New MySql.Data.MySqlClient.MySqlCommand
                 With ModCommand
@@ -616,7 +618,7 @@ Public Class CustomMysql
         Dim CodeOut(1000) As CodeEntryLogs
         Dim PullQuery As String = "SELECT TIMESTAMP,SubmittedCode FROM UserCodes where HardwareID = @UnID"
         Dim DownloadConnect As New MySql.Data.MySqlClient.MySqlConnection
-        Dim ConnectionString As String = "server=db-host.example;uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
+        Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using ModCommand As New MySql.Data.MySqlClient.MySqlCommand
                 With ModCommand
@@ -650,10 +652,10 @@ Public Class CustomMysql
         If CheckModderHardware(ModderName, HardWareID) = True Then
             Dim FileOut(10000) As FileListData
             Dim PullQuery As String = "SELECT id,TIMESTAMP," & vbNewLine &
-                        "Alpha,Beta,Public,PreviewImage,PofoMoveset," & vbNewLine &
+                        "Alpha,Beta,Public,PreviewImage,PofoMoveset,WrestlerName,Source,Attire," & vbNewLine &
                         "HashTag1,HashTag2,HashTag3,HashTag4,HashTag5 FROM ServerFiles Where Source = @Modder  LIMIT 10000"
             Dim ListConnect As New MySql.Data.MySqlClient.MySqlConnection
-            Dim ConnectionString As String = "server=db-host.example;uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolFileDatabase;port=3211;"
+            Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolFileDatabase;port=3211;"
             Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
                 Using ListCommand As New MySql.Data.MySqlClient.MySqlCommand
                     With ListCommand
@@ -738,7 +740,7 @@ Public Class CustomMysql
         Next
         Dim UploadFileIDs As String = "(" & String.Join(",", ParamNames.ToArray()) & ")"
         PullQuery = PullQuery & UploadFileIDs
-        Dim ConnectionString As String = "server=db-host.example;uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
+        Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using ModCommand As New MySql.Data.MySqlClient.MySqlCommand
                 With ModCommand
@@ -774,7 +776,7 @@ Public Class CustomMysql
         Dim ReturnedModder As String = ""
         Dim ModdingQuery = "SELECT ModderName FROM ModMakerCodes where HardwareID = @Hardware"
         Dim ModdingConnect As New MySql.Data.MySqlClient.MySqlConnection
-        Dim ConnectionString As String = "server=db-host.example;uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
+        Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using ModCommand As New MySql.Data.MySqlClient.MySqlCommand
                 With ModCommand
@@ -817,7 +819,7 @@ Public Class CustomMysql
             Exit Sub
         End If
         Dim RemoveConnect As New MySql.Data.MySqlClient.MySqlConnection
-        Dim ConnectionString As String = "server=db-host.example;uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
+        Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using ModCommand As New MySql.Data.MySqlClient.MySqlCommand
                 With ModCommand
@@ -854,7 +856,7 @@ Public Class CustomMysql
         Dim PullQuery As String = "SELECT PacID,WrestlerName,Default2K18,ServerPofo,ServerMoveset,Available,Uploadable,PofoFile,MovesetFile " & vbNewLine &
                                   "FROM WrestlerSlotDataBase"
         Dim DownloadConnect As New MySql.Data.MySqlClient.MySqlConnection
-        Dim ConnectionString As String = "server=db-host.example;uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolFileDatabase;port=3211;"
+        Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolFileDatabase;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using ModCommand As New MySql.Data.MySqlClient.MySqlCommand
                 With ModCommand
@@ -896,7 +898,7 @@ Public Class CustomMysql
                                     "        @PoMove,@Pofo,@Move," & vbNewLine &
                                     "        @HT1,@HT2,@HT3,@HT4,@HT5)"
         Dim SubmitConnect As New MySql.Data.MySqlClient.MySqlConnection
-        Dim ConnectionString As String = "server=db-host.example;uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolFileDatabase;port=3211;"
+        Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolFileDatabase;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using SubmitCommand As New MySql.Data.MySqlClient.MySqlCommand
                 With SubmitCommand

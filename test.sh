@@ -26,6 +26,11 @@ for host in 127.0.0.1 localhost; do
         GRANT ALL ON WrestleToolFileDatabase.* TO 'appuser'@'$host';"
 done
 
+# The NTP stand-in on 127.0.0.1:123.
+dotnet build 001_DrateVan/stubs/ntp >/dev/null
+mono 001_DrateVan/stubs/ntp/bin/Debug/net48/NtpStub.exe &
+PIDS+=($!)
+
 dotnet build 001_DrateVan/example >/dev/null
 dotnet build 002_ObnoDex/example >/dev/null
 xvfb-run -a dotnet test 001_DrateVan/tests

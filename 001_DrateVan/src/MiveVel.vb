@@ -77,6 +77,8 @@ Public Class MiveVel
     Public Shared DamageOffset() As Integer
     Public Shared TimerPointer() As Long
     Public Shared BuyLink As String = ""
+    ' The NTP servers GetNetworkTime asks, in order.
+    Public Shared TimeServers As String() = New String() {"time.windows.com", "time.google.com", "pool.ntp.org"}
 
     ''' <summary>
     ''' The exe is hashed with SHA-256 and the version is chosen by exact hash. Only VersionValid is
@@ -1005,7 +1007,6 @@ Public Class MiveVel
     End Function
     Public Shared Function GetNetworkTime() As DateTime
         Dim NetworkTime As DateTime = Nothing
-        Dim TimeServers As String() = New String() {"time.windows.com", "time.google.com", "pool.ntp.org"}
         Dim i As Integer = 0
         ' Servers are tried in order until one answers. If none answers, the result stays the
         ' default DateTime, which equals DateTime.MinValue.

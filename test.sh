@@ -31,6 +31,11 @@ dotnet build 001_DrateVan/stubs/ntp >/dev/null
 mono 001_DrateVan/stubs/ntp/bin/Debug/net48/NtpStub.exe &
 PIDS+=($!)
 
+# moto's S3 server on 127.0.0.1:4566.
+python3 -m moto.server -H 127.0.0.1 -p 4566 >"$WORK/s3.log" 2>&1 &
+PIDS+=($!)
+for _ in $(seq 60); do (echo >/dev/tcp/127.0.0.1/4566) 2>/dev/null && break; sleep 0.5; done
+
 dotnet build 001_DrateVan/example >/dev/null
 dotnet build 002_ObnoDex/example >/dev/null
 xvfb-run -a dotnet test 001_DrateVan/tests

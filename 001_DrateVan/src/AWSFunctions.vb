@@ -11,12 +11,14 @@ Public Class AWSFunctions
     Const AWS_SECRET_KEY As String = "YOUR_AWS_SECRET_KEY"
     Const AWS_BUCKET As String = "wrestle-plus-tool-storage"
     Const AWS_UPLOAD_BUCKET As String = "wrestle-plus-upload-storage"
+    ' The S3 endpoint every client uses.
+    Public Shared S3Config As New AmazonS3Config With {.RegionEndpoint = Amazon.RegionEndpoint.USEast1}
 
     Private Property s3Client As IAmazonS3
 
     Sub New()
         Try
-            s3Client = New AmazonS3Client(AWS_ACCESS_KEY, AWS_SECRET_KEY, Amazon.RegionEndpoint.USEast1)
+            s3Client = New AmazonS3Client(AWS_ACCESS_KEY, AWS_SECRET_KEY, S3Config)
         Catch e As Exception
 
         End Try
@@ -174,7 +176,7 @@ Public Class AWSFunctions
                     MessageBox.Show(listResponse.S3Objects.Count)
                     For i As Integer = 0 To listResponse.S3Objects.Count - 1
                         Dim obj As S3Object = listResponse.S3Objects(i)
-                        If obj.Key = FileName Then
+                        If obj.Key = _CurrentUploadedFile Then
                             errtext = "File already exists"
                             GoTo quickend
                         End If
@@ -192,7 +194,7 @@ Public Class AWSFunctions
                 Dim info As FileInfo = New FileInfo(localPath)
                 Dim name = info.Name
                 Dim putRequest As PutObjectRequest = New PutObjectRequest()
-                putRequest.BucketName = AWS_BUCKET
+                putRequest.BucketName = AWS_UPLOAD_BUCKET
                 putRequest.StorageClass = S3StorageClass.OneZoneInfrequentAccess
                 putRequest.ServerSideEncryptionMethod = ServerSideEncryptionMethod.None
                 putRequest.CannedACL = S3CannedACL.BucketOwnerFullControl
@@ -292,7 +294,7 @@ quickend:
 
             Dim sKey As String = "YOUR_AWS_UPLOAD_SECRET_KEY"
 
-            s3UploadClient = New AmazonS3Client(aKey, sKey, Amazon.RegionEndpoint.USEast1)
+            s3UploadClient = New AmazonS3Client(aKey, sKey, S3Config)
         Catch e1 As Exception
             MessageBox.Show(e1.Message)
         End Try
@@ -301,7 +303,7 @@ quickend:
         If _UploadInfo._LocalFileLocation.Count > 5 Then
             MessageBox.Show("Too Many Files Requested")
             s3UploadClient.Dispose()
-            s3Client = New AmazonS3Client(AWS_ACCESS_KEY, AWS_SECRET_KEY, Amazon.RegionEndpoint.USEast1)
+            s3Client = New AmazonS3Client(AWS_ACCESS_KEY, AWS_SECRET_KEY, S3Config)
             Exit Sub
         End If
 
@@ -313,7 +315,7 @@ quickend:
                     MessageBox.Show("Error Uploading File: " + _UploadInfo._LocalFileLocation.Item(t))
                     'complete failure. Something went wrong
                     s3UploadClient.Dispose()
-                    s3Client = New AmazonS3Client(AWS_ACCESS_KEY, AWS_SECRET_KEY, Amazon.RegionEndpoint.USEast1)
+                    s3Client = New AmazonS3Client(AWS_ACCESS_KEY, AWS_SECRET_KEY, S3Config)
                     Exit Sub
                 End If
             Next
@@ -323,7 +325,7 @@ quickend:
         End If
 
         s3UploadClient.Dispose()
-        s3Client = New AmazonS3Client(AWS_ACCESS_KEY, AWS_SECRET_KEY, Amazon.RegionEndpoint.USEast1)
+        s3Client = New AmazonS3Client(AWS_ACCESS_KEY, AWS_SECRET_KEY, S3Config)
     End Sub
 
     Sub UploadFileTransferProgress(ByVal sender As Object, ByVal e As Amazon.Runtime.StreamTransferProgressArgs)

@@ -36,11 +36,11 @@ Public Class MessageBoxes
             Dim Forms As Form()
             Try
                 Forms = Application.OpenForms.Cast(Of Form)().ToArray()
-            Catch ex As InvalidOperationException
+            Catch ex As Exception
                 Continue Do
             End Try
             For Each Box In Forms
-                If Box.GetType().Name <> "MessageBoxForm" OrElse Not Handled.Add(Box) Then Continue For
+                If Box.GetType().Name <> "MessageBoxForm" OrElse Not Box.IsHandleCreated OrElse Not Handled.Add(Box) Then Continue For
                 Dim TextField As FieldInfo = Box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                 SyncLock Shown
                     Shown.Add(CStr(TextField.GetValue(Box)))

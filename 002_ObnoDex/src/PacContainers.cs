@@ -107,18 +107,15 @@ namespace ObnoDex
             {
                 return null;
             }
-            foreach (PachInformation SentPach in PachFileList)
+            PachInformation SentPach = FindPach(Name);
+            if (SentPach == null)
             {
-                if (Operators.CompareString(SentPach.Name, Name, false) == 0)
-                {
-                    FileReader.BaseStream.Seek(SentPach.Offset, SeekOrigin.Begin);
-                    byte[] TempData = FileReader.ReadBytes(ReadableLength(SentPach.Length));
-                    FileReader.Close();
-                    return TempData;
-                }
+                return null;
             }
-
-            return null;
+            FileReader.BaseStream.Seek(SentPach.Offset, SeekOrigin.Begin);
+            byte[] TempData = FileReader.ReadBytes(ReadableLength(SentPach.Length));
+            FileReader.Close();
+            return TempData;
 
         }
 
@@ -133,17 +130,7 @@ namespace ObnoDex
             {
                 MessageBox.Show("no pach in list");
             }
-            if (PachFileList[0].PachParts.Length > DataCount && PachFileList[0].PachParts[DataCount] != null) // We found the part we want
-            {
-                FileReader.BaseStream.Seek(PachFileList[0].Offset + PachFileList[0].PachParts[DataCount].Offset, SeekOrigin.Begin);
-                byte[] TempData = FileReader.ReadBytes(ReadableLength(PachFileList[0].PachParts[DataCount].Length));
-                FileReader.Close();
-                return TempData;
-            }
-            else
-            {
-                return null; // The part we requested wasn't in the container
-            }
+            return ReadPart(PachFileList[0], DataCount);
         }
 
         public static object ReturnDataPart(string FilePath, string DataName)
@@ -152,21 +139,7 @@ namespace ObnoDex
             {
                 return null;
             }
-            else
-            {
-                foreach (PartInformation Part in PachFileList[0].PachParts)
-                {
-                    if (Operators.CompareString(Part.Name, DataName, false) == 0)
-                    {
-                        FileReader.BaseStream.Seek(PachFileList[0].Offset + Part.Offset, SeekOrigin.Begin);
-                        byte[] temp_data = FileReader.ReadBytes(ReadableLength(Part.Length));
-                        FileReader.Close();
-                        return temp_data;
-                    }
-                }
-            }
-
-            return null;
+            return ReadPart(PachFileList[0], DataName);
 
         }
 

@@ -31,6 +31,7 @@ Public Class AWSFunctions
             If Not (AmazonS3Util.DoesS3BucketExist(s3Client, bucketName)) Then
                 errtext = "Bucket does not exist"
             Else
+                errtext = "File not found"
                 Dim listRequest As New ListObjectsRequest()
                 listRequest.BucketName = bucketName
 
@@ -40,11 +41,13 @@ Public Class AWSFunctions
                     For i = 0 To listResponse.S3Objects.Count - 1
                         Dim obj As S3Object = listResponse.S3Objects(i)
                         If Replace(obj.Key, (folderName + "/"), "") = FileName Then
+                            errtext = ""
                             Dim getRequest As New GetObjectRequest()
                             getRequest.BucketName = bucketName
                             getRequest.Key = obj.Key
-                            Dim temp As GetObjectResponse = s3Client.GetObject(getRequest)
-                            temp.WriteResponseStreamToFile(target + FileName)
+                            Using temp As GetObjectResponse = s3Client.GetObject(getRequest)
+                                temp.WriteResponseStreamToFile(target + FileName)
+                            End Using
                             Exit Do
                         End If
                     Next
@@ -126,12 +129,12 @@ Public Class AWSFunctions
                                     File.WriteAllBytes(SaveLocation, readBytes)
                                 End Using
                             Catch e As Exception
-                                MessageBox.Show(e.Message)
+                                errtext = e.Message
                             End Try
 
                             Exit Do
                         End If
-                        If i = listResponse.S3Objects.Count - 1 Then
+                        If i = listResponse.S3Objects.Count - 1 AndAlso Not listResponse.IsTruncated Then
                             errtext = "File not found"
                         End If
 
@@ -205,6 +208,7 @@ Public Class AWSFunctions
                 Do
                     Threading.Thread.Sleep(100)
                 Loop Until myTask.IsCompleted = True
+                myTask.GetAwaiter().GetResult()
             End If
 quickend:
         Catch amazonS3Exception As AmazonS3Exception
@@ -236,6 +240,7 @@ quickend:
         Dim _DownloadInfo As DownloadArgs = e.Argument
         If _DownloadInfo._ServerFileLocation.Count > 21 Then
             MessageBox.Show("Too Many Files Requested")
+            _DownloadSuccess = False
             Exit Sub
         End If
         _DownloadSuccess = True
@@ -329,7 +334,7 @@ quickend:
     End Sub
 
     Sub UploadFileTransferProgress(ByVal sender As Object, ByVal e As Amazon.Runtime.StreamTransferProgressArgs)
-        Console.Write("\r{0} ({1:P0})", Path.GetFileName(_CurrentUploadedFile), e.PercentDone)
+        Console.Write(vbCr & "{0} ({1}%)", Path.GetFileName(_CurrentUploadedFile), e.PercentDone)
         UploadingFileWorker.ReportProgress(e.PercentDone)
     End Sub
     Sub UploadingFileWorker_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles UploadingFileWorker.ProgressChanged

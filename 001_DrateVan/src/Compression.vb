@@ -27,7 +27,12 @@ Public Class Compression
             Dim intLengthTotal As Integer = BitConverter.ToInt32(byteLengthTotal, 0)
             msDecompress.Position = 0
             Dim byteSource(intLengthTotal - 1) As Byte
-            gzs.Read(byteSource, 0, intLengthTotal)
+            ' Read may return fewer bytes than asked, so read until the whole length is in.
+            Dim intOffset As Integer = 0, intRead As Integer
+            Do
+                intRead = gzs.Read(byteSource, intOffset, intLengthTotal - intOffset)
+                intOffset += intRead
+            Loop While intRead > 0 AndAlso intOffset < intLengthTotal
             gzs.Dispose()
             msDecompress.Dispose()
             Return byteSource

@@ -249,7 +249,7 @@ Public Class CustomMysql
         PullQuery = PullQuery & " and " & GameNameFull.ToString & " = 1"
         Dim ModIndex As Integer = 0
         For Each Mod_Code In ModderCodes
-            PullQuery = PullQuery & " or Passcode = @Mod" & ModIndex
+            PullQuery = PullQuery & " or (Passcode = @Mod" & ModIndex & " and " & GameNameFull.ToString & " = 1)"
             ModIndex += 1
         Next
         PullQuery = PullQuery & " LIMIT 10000"
@@ -403,17 +403,19 @@ Public Class CustomMysql
     End Function
     Private Shared Function HardwareIdentifier(HardwareClass As String, HardwareProperty As String, Optional MustBeTrueProperty As String = "")
         Dim PropertyValue As String = ""
-        Dim ManageClass As ManagementClass = New ManagementClass(HardwareClass)
-        Dim ManageCollec As ManagementObjectCollection = ManageClass.GetInstances()
-        For Each managementObject As ManagementObject In ManageCollec
-            If (CStr(MustBeTrueProperty) = "" OrElse CBool(managementObject(MustBeTrueProperty))) AndAlso CStr(PropertyValue) = "" Then
-                Try
-                    PropertyValue = managementObject(HardwareProperty).ToString()
-                Catch ex As Exception
-                    'Do nothing
-                End Try
-            End If
-        Next
+        Using ManageClass As ManagementClass = New ManagementClass(HardwareClass)
+            Using ManageCollec As ManagementObjectCollection = ManageClass.GetInstances()
+                For Each managementObject As ManagementObject In ManageCollec
+                    If (CStr(MustBeTrueProperty) = "" OrElse CBool(managementObject(MustBeTrueProperty))) AndAlso CStr(PropertyValue) = "" Then
+                        Try
+                            PropertyValue = managementObject(HardwareProperty).ToString()
+                        Catch ex As Exception
+                            'Do nothing
+                        End Try
+                    End If
+                Next
+            End Using
+        End Using
         Return PropertyValue
     End Function
     Private Shared Function CPUID()
@@ -732,6 +734,7 @@ Public Class CustomMysql
 
     Public Shared Function GetDownloadData(FileIDList As List(Of String)) As ModDownloadsLogs()
         Dim DownLogOut(100000) As ModDownloadsLogs
+        If FileIDList.Count = 0 Then Return DownLogOut
         Dim PullQuery As String = "SELECT TIMESTAMP,Fileid FROM Downloads where Fileid IN "
         Dim DownloadConnect As New MySql.Data.MySqlClient.MySqlConnection
         Dim ParamNames As New List(Of String)

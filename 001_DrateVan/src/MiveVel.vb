@@ -1018,8 +1018,8 @@ Public Class MiveVel
         Return NetworkTime
     End Function
     ''' <summary>
-    ''' No return type is declared, so this returns Object. It gives Nothing on a socket failure,
-    ''' and the caller turns that into a default DateTime.
+    ''' No return type is declared, so this returns Object. It gives Nothing when the name lookup or
+    ''' the socket fails, and the caller turns that into a default DateTime.
     ''' </summary>
     Public Shared Function GetNetworkTime(ntpServer As String)
 
@@ -1029,30 +1029,30 @@ Public Class MiveVel
         ' Setting the Leap Indicator, Version Number and Mode values
         ntpData(0) = &H1B 'LI = 0 (no warning), VN = 3 (IPv4 only), Mode = 3 (Client Mode)
 
-        ' Only the socket steps below are inside the Try, so a failed name lookup throws out of
-        ' this method instead of returning Nothing.
-        Dim addresses As IPAddress() = Dns.GetHostEntry(ntpServer).AddressList
-
-        ' The UDP port number assigned to NTP is 123
-        Dim ipEndPoint As New IPEndPoint(addresses(0), 123)
-
         Dim runtime As ULong, time As ULong
         Try
+            ' A failed name lookup returns Nothing too, so the next server can be tried.
+            Dim addresses As IPAddress() = Dns.GetHostEntry(ntpServer).AddressList
+
+            ' The UDP port number assigned to NTP is 123
+            Dim ipEndPoint As New IPEndPoint(addresses(0), 123)
+
             ' NTP uses UDP
-            Dim socket As New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
+            Using socket As New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
 
-            ' The socket is IPv4 only, and it uses whichever address the lookup lists first.
-            socket.Connect(ipEndPoint)
+                ' The socket is IPv4 only, and it uses whichever address the lookup lists first.
+                socket.Connect(ipEndPoint)
 
-            ' With a 3000 ms timeout, Receive throws after three seconds of silence. The Catch
-            ' then returns Nothing so the next server can be tried.
-            socket.ReceiveTimeout = 3000
+                ' With a 3000 ms timeout, Receive throws after three seconds of silence. The Catch
+                ' then returns Nothing so the next server can be tried.
+                socket.ReceiveTimeout = 3000
 
 
-            ' Stops code hang if NTP is blocked
-            socket.Send(ntpData)
-            socket.Receive(ntpData)
-            socket.Close()
+                ' Stops code hang if NTP is blocked
+                socket.Send(ntpData)
+                socket.Receive(ntpData)
+                socket.Close()
+            End Using
         Catch ex As Exception
             Return Nothing
         End Try

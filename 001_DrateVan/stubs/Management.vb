@@ -6,6 +6,7 @@ Imports System.IO
 
 Namespace Global.System.Management
     Public Class ManagementClass
+        Implements IDisposable
         Private ReadOnly ClassPath As String
 
         Public Sub New(path As String)
@@ -60,10 +61,18 @@ Namespace Global.System.Management
                 Return New String() {}
             End Try
         End Function
+
+        ' Files read here are closed at once, so there is nothing left to release.
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
     End Class
 
     Public Class ManagementObjectCollection
         Inherits List(Of ManagementObject)
+        Implements IDisposable
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
     End Class
 
     Public Class ManagementObject

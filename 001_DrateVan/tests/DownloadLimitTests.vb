@@ -22,7 +22,8 @@ Public Class DownloadLimitTests
 
     <Fact>
     Public Sub NetworkTimeComesFromTheFirstServerThatAnswers()
-        MiveVel.TimeServers = {"127.0.0.2", "localhost"}
+        MiveVel.TimeServers = {"no-such-host.invalid", "127.0.0.2", "localhost"}
+        Assert.Null(MiveVel.GetNetworkTime("no-such-host.invalid"))
         Assert.Null(MiveVel.GetNetworkTime("127.0.0.2"))
         Dim Answer As Date = MiveVel.GetNetworkTime()
         Assert.InRange(Answer, Date.Now.AddMinutes(-1), Date.Now.AddMinutes(1))

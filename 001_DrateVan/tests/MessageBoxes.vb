@@ -10,11 +10,14 @@ Imports System.Threading
 Public Class MessageBoxes
     Private Shared ReadOnly Shown As New List(Of String)
     Private Shared Closer As Thread
+    ''' <summary>Called with each box's text while the box is still open.</summary>
+    Public Shared WhenShown As Action(Of String)
 
     ''' <summary>Starts the closer if needed and forgets the texts seen so far.</summary>
     Public Shared Sub Clear()
         SyncLock Shown
             Shown.Clear()
+            WhenShown = Nothing
             If Closer Is Nothing Then
                 Closer = New Thread(AddressOf CloseEach) With {.IsBackground = True}
                 Closer.Start()
@@ -42,9 +45,11 @@ Public Class MessageBoxes
             For Each Box In Forms
                 If Box.GetType().Name <> "MessageBoxForm" OrElse Not Box.IsHandleCreated OrElse Not Handled.Add(Box) Then Continue For
                 Dim TextField As FieldInfo = Box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                Dim Text As String = CStr(TextField.GetValue(Box))
                 SyncLock Shown
-                    Shown.Add(CStr(TextField.GetValue(Box)))
+                    Shown.Add(Text)
                 End SyncLock
+                WhenShown?.Invoke(Text)
                 Box.BeginInvoke(New MethodInvoker(AddressOf Box.Close))
             Next
         Loop

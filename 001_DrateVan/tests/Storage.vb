@@ -15,11 +15,12 @@ Public Class Storage
     Public Shared Sub Reset()
         AWSFunctions.S3Config = New AmazonS3Config With {.ServiceURL = "http://127.0.0.1:4566", .ForcePathStyle = True}
         Client = New AmazonS3Client("test", "test", AWSFunctions.S3Config)
+        ' moto forgets every bucket and object.
+        Using Web As New Net.WebClient()
+            Web.UploadString(AWSFunctions.S3Config.ServiceURL & "/moto-api/reset", "")
+        End Using
         For Each Bucket In {ToolBucket, UploadBucket}
             Client.PutBucket(Bucket)
-            For Each Key In Keys(Bucket)
-                Client.DeleteObject(Bucket, Key)
-            Next
         Next
     End Sub
 

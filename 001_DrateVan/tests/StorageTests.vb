@@ -18,6 +18,8 @@ Public Class StorageTests
         Assert.Equal("", Functions.GetFileFromFolder(Storage.ToolBucket, "Strings", "string.pac", Folder))
         Assert.Equal(New Byte() {1, 2, 3}, File.ReadAllBytes(Folder & "string.pac"))
         Assert.Equal("Bucket does not exist", Functions.GetFileFromFolder("no-such-bucket", "Strings", "string.pac", Folder))
+        Assert.Equal("File not found", Functions.GetFileFromFolder(Storage.ToolBucket, "Strings", "other.pac", Folder))
+        Assert.False(File.Exists(Folder & "other.pac"))
     End Sub
 
     <Fact>
@@ -31,6 +33,19 @@ Public Class StorageTests
         Assert.Equal("File not found", Functions.DownloadFile("c.pac", Folder & "c"))
         Assert.False(File.Exists(Folder & "c"))
         Assert.Equal({"a.pac Found", "b.pac Found", "File not found"}, MessageBoxes.Texts())
+
+        ' A file that can't be written is a failure, not the save location.
+        Assert.NotEqual(Folder & "none/b", Functions.DownloadFile("b.pac", Folder & "none/b"))
+    End Sub
+
+    <Fact>
+    Public Sub DownloadFindsAFileOnALaterListingPage()
+        For i = 0 To 999
+            Storage.Put(Storage.ToolBucket, "Page1/" & i & ".pac", {1})
+        Next
+        Storage.Put(Storage.ToolBucket, "zz.pac", {2})
+        Assert.Equal(Folder & "zz", New AWSFunctions().DownloadFile("zz.pac", Folder & "zz"))
+        Assert.Equal(New Byte() {2}, File.ReadAllBytes(Folder & "zz"))
     End Sub
 
     <Fact>
@@ -102,6 +117,19 @@ Public Class StorageTests
         Assert.Contains("Error Uploading File: " & Folder & "entrance.pac", MessageBoxes.Texts())
         Assert.DoesNotContain("File Does Not Exist", MessageBoxes.Texts())
         Assert.Single(Database.Rows(Database.FileDatabase, "SELECT id FROM ServerFiles"))
+    End Sub
+
+    <Fact>
+    Public Sub AFailedPutIsAnUploadErrorAndNoModIsSubmitted()
+        Database.Execute(Database.UserInformation, "INSERT INTO ModMakerCodes (Code, ModderName, HardwareID) VALUES ('M-1', 'Modder1', 'hw')")
+        File.WriteAllBytes(Folder & "entrance.pac", {3})
+        ' The bucket goes away after it was listed and before the file is put.
+        MessageBoxes.WhenShown = Sub(Text)
+                                     If Text = "File Does Not Exist" Then Storage.Client.DeleteBucket(Storage.UploadBucket)
+                                 End Sub
+        Upload(New AWSFunctions(), "hw", "entrance.pac")
+        Assert.Contains("Error Uploading File: " & Folder & "entrance.pac", MessageBoxes.Texts())
+        Assert.Empty(Database.Rows(Database.FileDatabase, "SELECT id FROM ServerFiles"))
     End Sub
 
     <Fact>

@@ -92,6 +92,7 @@ namespace ObnoDex
         {
             if (OpenPacFile(FilePath) == null || PachFileList.Length <= Count || PachFileList[Count] == null) // Make sure the file could be opened, and that the specified container exists
             {
+                FileReader.Close();
                 return null;
             }
             FileReader.BaseStream.Seek(PachFileList[Count].Offset, SeekOrigin.Begin);
@@ -110,6 +111,7 @@ namespace ObnoDex
             PachInformation SentPach = FindPach(Name);
             if (SentPach == null)
             {
+                FileReader.Close();
                 return null;
             }
             FileReader.BaseStream.Seek(SentPach.Offset, SeekOrigin.Begin);
@@ -147,6 +149,7 @@ namespace ObnoDex
         {
             if (OpenPacFile(FilePath) == null  || PachFileList.Length <= PachCount || PachFileList[PachCount] == null) // Make sure the file could be opened, and that the specified container exists
             {
+                FileReader.Close();
                 return null;
             }
             return ReadPart(PachFileList[PachCount], DataCount);
@@ -157,6 +160,7 @@ namespace ObnoDex
         {
             if (OpenPacFile(FilePath) == null || PachFileList.Length <= PachCount || PachFileList[PachCount] == null) // Make sure the file could be opened, and that the specified container exists
             {
+                FileReader.Close();
                 return null;
             }
             return ReadPart(PachFileList[PachCount], DataName);
@@ -186,7 +190,7 @@ namespace ObnoDex
         {
             foreach (PachInformation SentPach in PachFileList)
             {
-                if (Operators.CompareString(SentPach.Name, PachName, false) == 0)
+                if (SentPach != null && Operators.CompareString(SentPach.Name, PachName, false) == 0)
                 {
                     return SentPach;
                 }
@@ -199,6 +203,7 @@ namespace ObnoDex
         {
             if (Pach == null || Pach.PachParts == null || Pach.PachParts.Length <= DataCount || Pach.PachParts[DataCount] == null)
             {
+                FileReader.Close();
                 return null;
             }
             FileReader.BaseStream.Seek(Pach.Offset + Pach.PachParts[DataCount].Offset, SeekOrigin.Begin);
@@ -219,6 +224,7 @@ namespace ObnoDex
                     }
                 }
             }
+            FileReader.Close();
             return null;
         }
 
@@ -227,7 +233,7 @@ namespace ObnoDex
         // OpenPacFile: Open a .pac file and get a list of where the files are
         public static object OpenPacFile(string FilePath)
         {
-            FileReader?.Close(); // A listing or a request that found nothing leaves the last file open
+            FileReader?.Close(); // A listing leaves the last file open
             FileReader = new BinaryReader(File.Open(FilePath, FileMode.Open, FileAccess.Read)); // Open the .pac file
             FileLength = FileReader.BaseStream.Length; // Get the file's total length
 
@@ -261,6 +267,7 @@ namespace ObnoDex
             // The file was long enough to read the header, but was the wrong type
             else
             {
+                FileReader.Close();
                 return null;
             }
         }
@@ -534,6 +541,7 @@ namespace ObnoDex
         {
             if (Count < 0 || Count * EntryLength > FileReader.BaseStream.Length - FileReader.BaseStream.Position)
             {
+                FileReader.Close();
                 throw new EndOfStreamException();
             }
         }

@@ -18,6 +18,9 @@ namespace ObnoDex.Tests
         static PachInformation[] Containers(object Listing) =>
             Listing as PachInformation[] ?? ((PachDirectory[])Listing).SelectMany(Directory => Directory.PacFiles).ToArray();
 
+        // A request that is done with the file leaves it free for others to write.
+        static void AssertClosed(string FilePath) => File.Open(FilePath, FileMode.Open, FileAccess.ReadWrite).Dispose();
+
         static void AssertParts(PartInformation[] Parts, params (string Name, long Offset, long Length)[] Expected) =>
             Assert.Equal(Expected, Parts.Select(Part => (Part.Name, Part.Offset, Part.Length)).ToArray());
 
@@ -50,14 +53,18 @@ namespace ObnoDex.Tests
         [Fact]
         public void AFileOfAnotherTypeGivesNull()
         {
-            Assert.Null(PacHandler.OpenPacFile(Write(Encoding.ASCII.GetBytes("ZIP!and more bytes"))));
+            string FilePath = Write(Encoding.ASCII.GetBytes("ZIP!and more bytes"));
+            Assert.Null(PacHandler.OpenPacFile(FilePath));
+            AssertClosed(FilePath);
         }
 
         [Fact]
         public void ATableRunningPastTheFileEndThrows()
         {
             byte[] Truncated = Concat(Encoding.ASCII.GetBytes("PACH"), Words(1000), new byte[24]);
-            Assert.Throws<EndOfStreamException>(() => PacHandler.OpenPacFile(Write(Truncated)));
+            string FilePath = Write(Truncated);
+            Assert.Throws<EndOfStreamException>(() => PacHandler.OpenPacFile(FilePath));
+            AssertClosed(FilePath);
             byte[] Hspc = Packages.Hspc(new ulong[] { 1 }, First);
             Words(0x10000).CopyTo(Hspc, 0x38);
             Assert.Throws<EndOfStreamException>(() => PacHandler.OpenPacFile(Write(Hspc)));
@@ -70,7 +77,9 @@ namespace ObnoDex.Tests
             Assert.Equal(Padded(Second), PacHandler.ReturnPachFile(FilePath, 1));
             Assert.Equal(Padded(First), PacHandler.ReturnPachFile(FilePath, "CONT0000"));
             Assert.Null(PacHandler.ReturnPachFile(FilePath, 2));
+            AssertClosed(FilePath);
             Assert.Null(PacHandler.ReturnPachFile(FilePath, "NOTTHERE"));
+            AssertClosed(FilePath);
         }
 
         [Fact]
@@ -80,7 +89,9 @@ namespace ObnoDex.Tests
             Assert.Equal(Part2, PacHandler.ReturnDataPart(FilePath, 1));
             Assert.Equal(Part1, PacHandler.ReturnDataPart(FilePath, "100"));
             Assert.Null(PacHandler.ReturnDataPart(FilePath, 2));
+            AssertClosed(FilePath);
             Assert.Null(PacHandler.ReturnDataPart(FilePath, "999"));
+            AssertClosed(FilePath);
         }
 
         [Fact]
@@ -99,9 +110,21 @@ namespace ObnoDex.Tests
             string FilePath = Epk8();
             Assert.Null(PacHandler.ReturnDataPart(FilePath, 2, 1));
             Assert.Null(PacHandler.ReturnDataPart(FilePath, 0, 2));
+            AssertClosed(FilePath);
             Assert.Null(PacHandler.ReturnDataPart(FilePath, "100", 1));
+            AssertClosed(FilePath);
             Assert.Null(PacHandler.ReturnDataPart(FilePath, 0, "NOTTHERE"));
             Assert.Null(PacHandler.ReturnDataPart(FilePath, "999", "CONT0000"));
+            AssertClosed(FilePath);
+
+            // A package with no container, and a container of a type with no part table
+            string Empty = Write(Directory("EPK8", new string[0]));
+            Assert.Null(PacHandler.ReturnPachFile(Empty, "CONT0000"));
+            Assert.Null(PacHandler.ReturnDataPart(Empty, "100"));
+            string Raw = Write(Directory("EPK8", new[] { "RAW00000" }, Encoding.ASCII.GetBytes("raw data")));
+            Assert.Null(PacHandler.ReturnDataPart(Raw, 0));
+            Assert.Null(PacHandler.ReturnDataPart(Raw, "100"));
+            AssertClosed(Raw);
         }
     }
 }

@@ -4,7 +4,6 @@ Public Class CustomMysql
     Public Shared DatabaseServer As String = "db-host.example"
 
     Public Shared Sub SubmitLogMySQL(SubmittedLog As ErrorLogClass)
-        Dim SubmitConnect As New MySql.Data.MySqlClient.MySqlConnection
         Dim Insertquery As String = "INSERT INTO HashTable (FileName,FileDate,FileVersion,FileDescription,UserDescription,SubmittedHash,UHashID) values (@FName,@FDate,@FVer,@FDesc,@UDesc,@Hash,@UHID)"
         Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
@@ -34,7 +33,6 @@ Public Class CustomMysql
         End Using
     End Sub
     Public Shared Sub EnterCodeMySQL(EnteredCode As String, HardWareIDNum As String)
-        Dim SubmitConnect As New MySql.Data.MySqlClient.MySqlConnection
         Dim Insertquery As String = "INSERT INTO UserCodes (HardwareID,SubmittedCode) values (@Hard,@Code) ON DUPLICATE KEY UPDATE TIMESTAMP=default;"
         Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
@@ -64,7 +62,6 @@ Public Class CustomMysql
     Public Shared Function RefreshCheckMySQL(EnteredCode As String)
         Dim RefreshOut(1000) As RefreshClass
         Dim RefQuery As String = "SELECT Code,AlreadyUsed FROM RefreshCodes"
-        Dim ViewConnect As New MySql.Data.MySqlClient.MySqlConnection
         Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using RefCommand As New MySql.Data.MySqlClient.MySqlCommand
@@ -106,7 +103,6 @@ Public Class CustomMysql
         Return ""
     End Function
     Public Shared Sub RefreshTakeMySQL(EnteredCode As String)
-        Dim SubmitConnect As New MySql.Data.MySqlClient.MySqlConnection
         Dim Insertquery As String = "UPDATE RefreshCodes SET AlreadyUsed=1, TIMESTAMP= DEFAULT  WHERE Code= @Code"
         Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
@@ -156,7 +152,6 @@ Public Class CustomMysql
             End If
         End If
         SQLQuery = SQLQuery & " and " & GameNameFull.ToString & " = 1"
-        Dim ViewConnect As New MySql.Data.MySqlClient.MySqlConnection
         Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolFileDatabase;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using ViewCommand As New MySql.Data.MySqlClient.MySqlCommand
@@ -197,7 +192,6 @@ Public Class CustomMysql
         Else
             UpdateQuery = "SELECT VersionNumber,Required,Alpha,Beta,Notes FROM AppVersion where Alpha = 0 and Beta = 0  ORDER BY id DESC LIMIT 1 "
         End If
-        Dim UpdateConnect As New MySql.Data.MySqlClient.MySqlConnection
         Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolFileDatabase;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using UpdateCommand As New MySql.Data.MySqlClient.MySqlCommand
@@ -253,7 +247,6 @@ Public Class CustomMysql
             ModIndex += 1
         Next
         PullQuery = PullQuery & " LIMIT 10000"
-        Dim ListConnect As New MySql.Data.MySqlClient.MySqlConnection
         Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolFileDatabase;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using ListCommand As New MySql.Data.MySqlClient.MySqlCommand
@@ -347,7 +340,6 @@ Public Class CustomMysql
         Return PullList
     End Function
     Friend Shared Sub ReportDownloadSQL(FileID As Integer, UniqueID As String)
-        Dim SubmitConnect As New MySql.Data.MySqlClient.MySqlConnection
         Dim Insertquery As String = "INSERT INTO Downloads (Fileid,UniqueID) values (@File,@Unique)"
         Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
@@ -406,7 +398,7 @@ Public Class CustomMysql
         Using ManageClass As ManagementClass = New ManagementClass(HardwareClass)
             Using ManageCollec As ManagementObjectCollection = ManageClass.GetInstances()
                 For Each managementObject As ManagementObject In ManageCollec
-                    If (CStr(MustBeTrueProperty) = "" OrElse CBool(managementObject(MustBeTrueProperty))) AndAlso CStr(PropertyValue) = "" Then
+                    If (MustBeTrueProperty = "" OrElse CBool(managementObject(MustBeTrueProperty))) AndAlso PropertyValue = "" Then
                         Try
                             PropertyValue = managementObject(HardwareProperty).ToString()
                         Catch ex As Exception
@@ -455,7 +447,6 @@ Public Class CustomMysql
     Public Shared Function ModUploadCheckMySQL(EnteredCode As String, HardwareIDCode As String, Optional OverwriteHardware As Boolean = False)
         Dim ModderOut As ModUploaderClass = Nothing
         Dim ModdingQuery = "SELECT Code,ModderName,HardwareID FROM ModMakerCodes where Code = @Code"
-        Dim ModdingConnect As New MySql.Data.MySqlClient.MySqlConnection
         Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using ModCommand As New MySql.Data.MySqlClient.MySqlCommand
@@ -495,7 +486,6 @@ Public Class CustomMysql
         End If
     End Function
     Public Shared Sub ModUploadUpdateMySQL(EnteredCode As String, HardwareIDCode As String)
-        Dim ModdingConnect As New MySql.Data.MySqlClient.MySqlConnection
         Dim Insertquery As String = "UPDATE ModMakerCodes SET HardwareID= @Hardware, TIMESTAMP= DEFAULT  WHERE Code= @Code"
         Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
@@ -527,7 +517,6 @@ Public Class CustomMysql
     Public Shared Function ModDownloadStats(UniqueID As String) As ModDownloadsLogs()
         Dim DownLogOut(1000) As ModDownloadsLogs
         Dim PullQuery As String = "SELECT TIMESTAMP,Fileid FROM Downloads where UniqueID = @UnID"
-        Dim DownloadConnect As New MySql.Data.MySqlClient.MySqlConnection
         Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using ModCommand As New MySql.Data.MySqlClient.MySqlCommand
@@ -570,7 +559,6 @@ Public Class CustomMysql
     Public Shared Function UserErrorLogStats(UniqueID As String) As UserErrorLogs()
         Dim ErrorOut(1000) As UserErrorLogs
         Dim PullQuery As String = "SELECT TIMESTAMP,FileName,FileDate,FileVersion,FileDescription,UserDescription FROM HashTable where UHashID = @UnID"
-        Dim DownloadConnect As New MySql.Data.MySqlClient.MySqlConnection
         Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using ModCommand As New MySql.Data.MySqlClient.MySqlCommand
@@ -619,7 +607,6 @@ Public Class CustomMysql
     Public Shared Function CodeEntryStats(UniqueID As String) As CodeEntryLogs()
         Dim CodeOut(1000) As CodeEntryLogs
         Dim PullQuery As String = "SELECT TIMESTAMP,SubmittedCode FROM UserCodes where HardwareID = @UnID"
-        Dim DownloadConnect As New MySql.Data.MySqlClient.MySqlConnection
         Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using ModCommand As New MySql.Data.MySqlClient.MySqlCommand
@@ -656,7 +643,6 @@ Public Class CustomMysql
             Dim PullQuery As String = "SELECT id,TIMESTAMP," & vbNewLine &
                         "Alpha,Beta,Public,PreviewImage,PofoMoveset,WrestlerName,Source,Attire," & vbNewLine &
                         "HashTag1,HashTag2,HashTag3,HashTag4,HashTag5 FROM ServerFiles Where Source = @Modder  LIMIT 10000"
-            Dim ListConnect As New MySql.Data.MySqlClient.MySqlConnection
             Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolFileDatabase;port=3211;"
             Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
                 Using ListCommand As New MySql.Data.MySqlClient.MySqlCommand
@@ -736,7 +722,6 @@ Public Class CustomMysql
         Dim DownLogOut(100000) As ModDownloadsLogs
         If FileIDList.Count = 0 Then Return DownLogOut
         Dim PullQuery As String = "SELECT TIMESTAMP,Fileid FROM Downloads where Fileid IN "
-        Dim DownloadConnect As New MySql.Data.MySqlClient.MySqlConnection
         Dim ParamNames As New List(Of String)
         For IDIndex = 0 To FileIDList.Count - 1
             ParamNames.Add("@F" & IDIndex)
@@ -750,7 +735,6 @@ Public Class CustomMysql
                     .Connection = dbConnection
                     .CommandText = PullQuery
                     .CommandType = CommandType.Text
-                    .Parameters.AddWithValue("@UnID", UploadFileIDs)
                     For IDIndex = 0 To FileIDList.Count - 1
                         .Parameters.AddWithValue("@F" & IDIndex, FileIDList(IDIndex))
                     Next
@@ -778,7 +762,6 @@ Public Class CustomMysql
     Public Shared Function CheckModderHardware(ModderName As String, ModderHardwareID As String) As Boolean
         Dim ReturnedModder As String = ""
         Dim ModdingQuery = "SELECT ModderName FROM ModMakerCodes where HardwareID = @Hardware"
-        Dim ModdingConnect As New MySql.Data.MySqlClient.MySqlConnection
         Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using ModCommand As New MySql.Data.MySqlClient.MySqlCommand
@@ -821,7 +804,6 @@ Public Class CustomMysql
         Else
             Exit Sub
         End If
-        Dim RemoveConnect As New MySql.Data.MySqlClient.MySqlConnection
         Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolUserInformation;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using ModCommand As New MySql.Data.MySqlClient.MySqlCommand
@@ -858,7 +840,6 @@ Public Class CustomMysql
         Dim SlotInfoOut(1023) As ServerSlotInformation
         Dim PullQuery As String = "SELECT PacID,WrestlerName,Default2K18,ServerPofo,ServerMoveset,Available,Uploadable,PofoFile,MovesetFile " & vbNewLine &
                                   "FROM WrestlerSlotDataBase"
-        Dim DownloadConnect As New MySql.Data.MySqlClient.MySqlConnection
         Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolFileDatabase;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using ModCommand As New MySql.Data.MySqlClient.MySqlCommand
@@ -900,7 +881,6 @@ Public Class CustomMysql
                                     "        values (@InRing,@Entrance,1,0,0,@Image," & vbNewLine &
                                     "        @PoMove,@Pofo,@Move," & vbNewLine &
                                     "        @HT1,@HT2,@HT3,@HT4,@HT5)"
-        Dim SubmitConnect As New MySql.Data.MySqlClient.MySqlConnection
         Dim ConnectionString As String = "server=" & DatabaseServer & ";uid=appuser;pwd=YOUR_DB_PASSWORD;database=WrestleToolFileDatabase;port=3211;"
         Using dbConnection As New MySql.Data.MySqlClient.MySqlConnection(ConnectionString)
             Using SubmitCommand As New MySql.Data.MySqlClient.MySqlCommand

@@ -898,17 +898,17 @@ Public Class MiveVel
         Return HashGenerator("sha256", FileName)
     End Function
     ''' <summary>
-    ''' HashedData is Object, so ComputeHash binds at run time. An unknown type shows a message and
+    ''' Hasher is Object, so ComputeHash binds at run time. An unknown type shows a message and
     ''' returns False instead of a string.
     ''' </summary>
     Public Shared Function HashGenerator(HashType As String, FileName As String)
-        Dim HashedData As Object
+        Dim Hasher As Object
         If HashType.ToLower = "md5" Then
-            HashedData = MD5.Create
+            Hasher = MD5.Create
         ElseIf HashType.ToLower = "sha1" Then
-            HashedData = SHA1.Create
+            Hasher = SHA1.Create
         ElseIf HashType.ToLower = "sha256" Then
-            HashedData = SHA256.Create
+            Hasher = SHA256.Create
         Else
             MsgBox("Type of hash unknown : " & HashType, MsgBoxStyle.Critical)
             Return False
@@ -917,7 +917,7 @@ Public Class MiveVel
             Dim InputStream As IO.FileStream = IO.File.OpenRead(FileName)
             InputStream.Position = 0
             ' The whole file is read from the start.
-            Dim HashCode As Object = PrintByteArray(HashedData.ComputeHash(InputStream))
+            Dim HashCode As Object = PrintByteArray(Hasher.ComputeHash(InputStream))
             InputStream.Close()
             Return HashCode
         Catch
@@ -998,7 +998,6 @@ Public Class MiveVel
             ' before now counts as free, all slots are available at once.
             Dim InternetTime As Date = GetNetworkTime()
             For i = 0 To DownloadTimes.Length - 1
-                DownloadTimes(i) = New DateTime()
                 DownloadTimes(i) = InternetTime
             Next
             Serialize.FileSerialize(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\Velmeren\WrestlePLUS\" & "APGTbWYbZU.bin", DownloadTimes, True, EncryptionKey)
@@ -1029,7 +1028,7 @@ Public Class MiveVel
         ' Setting the Leap Indicator, Version Number and Mode values
         ntpData(0) = &H1B 'LI = 0 (no warning), VN = 3 (IPv4 only), Mode = 3 (Client Mode)
 
-        Dim runtime As ULong, time As ULong
+        Dim intPart As ULong, fractPart As ULong
         Try
             ' A failed name lookup returns Nothing too, so the next server can be tried.
             Dim addresses As IPAddress() = Dns.GetHostEntry(ntpServer).AddressList
@@ -1058,20 +1057,20 @@ Public Class MiveVel
         End Try
 
         ' Offset to get to the "Transmit Timestamp" field (time at which the reply departed the server for the client, in 64-bit timestamp format."
-        runtime = BitConverter.ToUInt32(ntpData, 40)
+        intPart = BitConverter.ToUInt32(ntpData, 40)
         ' Bytes 40 to 43 hold the transmit timestamp's seconds and bytes 44 to 47 hold its
         ' fraction, so the reply must be the full 48 bytes.
-        time = BitConverter.ToUInt32(ntpData, 44)
+        fractPart = BitConverter.ToUInt32(ntpData, 44)
 
-        ' Keep only the integer part
-        Dim intPart As ULong = SwapEndianness(runtime)
+        ' Both fields come big-endian
+        intPart = SwapEndianness(intPart)
 
-        time = SwapEndianness(time)
+        fractPart = SwapEndianness(fractPart)
 
-        ' intPart is whole seconds since 1900 and time is the fraction in units of 1/2^32 of a
+        ' intPart is whole seconds since 1900 and fractPart is the fraction in units of 1/2^32 of a
         ' second. For example, 10 seconds with a fraction of &H80000000 gives 10000 + 500 = 10500
         ' ms.
-        Dim milliseconds As Decimal = (CType(intPart, Decimal) * 1000) + ((CType(time, Decimal) * 1000) / &H100000000L)
+        Dim milliseconds As Decimal = (CType(intPart, Decimal) * 1000) + ((CType(fractPart, Decimal) * 1000) / &H100000000L)
         ' The NTP era starts at midnight UTC on the first day of 1900, so the kind must be Utc for
         ' ToLocalTime to shift it correctly.
         Dim networkDateTime As DateTime = (New DateTime(1900, 1, 1, 0, 0, 0, DateTimeKind.Utc)).AddMilliseconds(Convert.ToInt64(milliseconds))

@@ -45,8 +45,8 @@ Public Class AWSFunctions
                             Dim getRequest As New GetObjectRequest()
                             getRequest.BucketName = bucketName
                             getRequest.Key = obj.Key
-                            Using temp As GetObjectResponse = s3Client.GetObject(getRequest)
-                                temp.WriteResponseStreamToFile(target + FileName)
+                            Using getResponse As GetObjectResponse = s3Client.GetObject(getRequest)
+                                getResponse.WriteResponseStreamToFile(target + FileName)
                             End Using
                             Exit Do
                         End If
@@ -95,10 +95,10 @@ Public Class AWSFunctions
                             Dim getRequest As New GetObjectRequest()
                             getRequest.BucketName = AWS_BUCKET
                             getRequest.Key = obj.Key
-                            Dim temp As GetObjectResponse = s3Client.GetObject(getRequest)
+                            Dim getResponse As GetObjectResponse = s3Client.GetObject(getRequest)
                             Try
-                                Using responseStream As Stream = temp.ResponseStream
-                                    Dim theLength As Long = temp.ContentLength
+                                Using responseStream As Stream = getResponse.ResponseStream
+                                    Dim theLength As Long = getResponse.ContentLength
                                     _LastDownloadSize = theLength
                                     Dim readBytes As Byte() = New Byte(CInt(theLength) - 1) {}
                                     Dim numRemaining As Long = theLength
@@ -193,15 +193,13 @@ Public Class AWSFunctions
 
                 Loop While Not IsNothing(listRequest)
                 MessageBox.Show("File Does Not Exist")
-                Dim localPath = FileName
-                Dim info As FileInfo = New FileInfo(localPath)
-                Dim name = info.Name
+                Dim info As FileInfo = New FileInfo(FileName)
                 Dim putRequest As PutObjectRequest = New PutObjectRequest()
                 putRequest.BucketName = AWS_UPLOAD_BUCKET
                 putRequest.StorageClass = S3StorageClass.OneZoneInfrequentAccess
                 putRequest.ServerSideEncryptionMethod = ServerSideEncryptionMethod.None
                 putRequest.CannedACL = S3CannedACL.BucketOwnerFullControl
-                putRequest.Key = name
+                putRequest.Key = info.Name
                 putRequest.InputStream = info.OpenRead()
                 putRequest.StreamTransferProgress = New EventHandler(Of Amazon.Runtime.StreamTransferProgressArgs)(AddressOf UploadFileTransferProgress)
                 Dim myTask As Task(Of PutObjectResponse) = s3UploadClient.PutObjectAsync(putRequest)

@@ -238,27 +238,25 @@ namespace ObnoDex
             FileLength = FileReader.BaseStream.Length; // Get the file's total length
 
             FileHeader = ReadHeader(); // Try getting the header of the .epk package
-            string unpackType;
-            unpackType = FileHeader.PackageType;
             // The package type was supported, try unpacking
-            if (Operators.CompareString(unpackType, "EPK8", false) == 0)
+            if (Operators.CompareString(FileHeader.PackageType, "EPK8", false) == 0)
             {
                 return UnpackEpk8();
             }
-            else if (Operators.CompareString(unpackType, "HSPC", false) == 0)
+            else if (Operators.CompareString(FileHeader.PackageType, "HSPC", false) == 0)
             {
                 return UnpackHSPC();
             }
-            else if (Operators.CompareString(unpackType, "EPAC", false) == 0)
+            else if (Operators.CompareString(FileHeader.PackageType, "EPAC", false) == 0)
             {
                 return UnpackEPAC();
             }
-            else if (Operators.CompareString(unpackType, "PACH", false) == 0)
+            else if (Operators.CompareString(FileHeader.PackageType, "PACH", false) == 0)
             {
                 return UnpackPACH();
 
             }
-            else if (Operators.CompareString(unpackType, "SHDC", false) == 0)
+            else if (Operators.CompareString(FileHeader.PackageType, "SHDC", false) == 0)
             {
                 return UnpackSHDC();
 
@@ -383,7 +381,7 @@ namespace ObnoDex
         {
             // Each name entry is 20 bytes in length, each offset entry 12 bytes
             CheckEntryCount(FileHeader.FileCount, 12L);
-            PachFileList = new PachInformation[(int)(FileHeader.FileCount - 1 + 1)];
+            PachFileList = new PachInformation[(int)FileHeader.FileCount];
             for (int fileEntry = 0; fileEntry <= FileHeader.FileCount - 1; fileEntry++)
             {
 
@@ -397,7 +395,6 @@ namespace ObnoDex
                 FileReader.BaseStream.Seek(fileEntry * 12, SeekOrigin.Current);
                 PachFileList[fileEntry].Offset = FileReader.ReadUInt32() * 0x800L;
                 PachFileList[fileEntry].Length = FileReader.ReadUInt32() * 0x100L;
-                PachFileList[fileEntry].PachParts = new PartInformation[0];
                 PachFileList[fileEntry].PachParts = GetPachParts(PachFileList[fileEntry]);
             }
             return PachFileList;
@@ -493,8 +490,7 @@ namespace ObnoDex
 
         public static PartInformation[] GetPachParts(PachInformation SentPach)
         {
-            PachInformation TempPach = SentPach;
-            FileReader.BaseStream.Seek(TempPach.Offset, SeekOrigin.Begin);
+            FileReader.BaseStream.Seek(SentPach.Offset, SeekOrigin.Begin);
             var PachParts = default(PartInformation[]);
 
             string PachType;
@@ -504,9 +500,9 @@ namespace ObnoDex
             {
                 long partCount = FileReader.ReadUInt32();
                 CheckEntryCount(partCount, 12L);
-                PachParts = new PartInformation[(int)(partCount - 1 + 1)];
+                PachParts = new PartInformation[(int)partCount];
 
-                for (int i = 0, loopTo = PachParts.Length - 1; i <= loopTo; i++)
+                for (int i = 0; i < PachParts.Length; i++)
                 {
                     PachParts[i] = new PartInformation();
                     PachParts[i].Name = Conversion.Hex(FileReader.ReadUInt32());
@@ -517,11 +513,11 @@ namespace ObnoDex
             }
             else if (Operators.CompareString(PachType, "SHDC", false) == 0) // Is a container with contents we can display, parse the file name and offset table
             {
-                FileReader.BaseStream.Seek((long)(TempPach.Offset + 0x1cL), SeekOrigin.Begin);
+                FileReader.BaseStream.Seek(SentPach.Offset + 0x1cL, SeekOrigin.Begin);
                 int nameTableOffset = (int)FileReader.ReadUInt32();
                 int partCount = (int)Math.Round((int)FileReader.ReadUInt32() / 16d - 1d) + 1;
 
-                FileReader.BaseStream.Seek((long)(TempPach.Offset + nameTableOffset), SeekOrigin.Begin);
+                FileReader.BaseStream.Seek(SentPach.Offset + nameTableOffset, SeekOrigin.Begin);
                 CheckEntryCount(partCount, 16L);
                 PachParts = new PartInformation[partCount];
                 for (var i = 0; i <= PachParts.Length - 1; i++)
